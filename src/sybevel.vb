@@ -35,6 +35,13 @@ Partial Public Class sybevel
         AddHandler Load, AddressOf TestAnimation_Load
     End Sub
 
+    Private Sub TestAnimation_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        rect = New Rectangle(0, 0, Me.Width, Me.Height)
+        ' Ring spacing: three inner rings and the rim split the radius into four.
+        Ratio = rect.Width \ 8
+        fnt = New Font(Me.Font, FontStyle.Bold)
+    End Sub
+
     Private Sub TestAnimation_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
         Tmr.Interval = 90
         TmrTwo.Interval = 200
@@ -103,14 +110,24 @@ Partial Public Class sybevel
     End Sub
 
     Private Sub dspElp(ByVal xrnd As Integer, ByVal yrnd As Integer)
+        Dim ge As Graphics = Me.CreateGraphics()
+        rectobj = New Rectangle(xrnd, yrnd, 8, 8)
+        ge.FillEllipse(System.Drawing.Brushes.Red, rectobj)
+        ge.Dispose()
     End Sub
 
     Private Sub dspNumber(ByVal xrnd As Integer, ByVal yrnd As Integer)
+        Dim gn As Graphics = Me.CreateGraphics()
+        ' Picked from the position, so the number only changes when the position is re-rolled.
+        gn.DrawString(Num_Ary((xrnd + yrnd) Mod Num_Ary.Length), fnt, System.Drawing.Brushes.Yellow, xrnd, yrnd)
+        gn.Dispose()
     End Sub
 
     Private Sub dspCharacter(ByVal xrnd As Integer, ByVal yrnd As Integer)
         Dim gx As Graphics = Me.CreateGraphics()
         Dim SolidBrush As New System.Drawing.SolidBrush(System.Drawing.Color.DarkRed)
+        gx.DrawString(Char_Ary((xrnd + yrnd) Mod Char_Ary.Length), fnt, SolidBrush, xrnd, yrnd)
+        SolidBrush.Dispose()
         gx.Dispose()
     End Sub
 
@@ -130,6 +147,14 @@ Partial Public Class sybevel
         g.DrawArc(pn, rect, 0, 360)
 
         g.Dispose()
+    End Sub
+
+    Private Sub InsideCircle()
+        Dim gc As Graphics = Me.CreateGraphics()
+        For i As Integer = 1 To 3
+            gc.DrawEllipse(pn, rect.Left + i * Ratio, rect.Top + i * Ratio, rect.Width - 2 * i * Ratio, rect.Height - 2 * i * Ratio)
+        Next
+        gc.Dispose()
     End Sub
 
     Private Sub Lighting()
