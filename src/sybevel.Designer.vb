@@ -5,6 +5,7 @@ Partial Class sybevel
     'UserControl 覆寫 Dispose 以清除元件清單。
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then AniControl(False)
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If

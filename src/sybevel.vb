@@ -45,6 +45,8 @@ Partial Public Class sybevel
     Private Sub TestAnimation_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
         Tmr.Interval = 90
         TmrTwo.Interval = 200
+        RemoveHandler Tmr.Tick, AddressOf TimeOnTick
+        RemoveHandler TmrTwo.Tick, AddressOf TimeOnTickTwo
         AddHandler Tmr.Tick, AddressOf TimeOnTick
         AddHandler TmrTwo.Tick, AddressOf TimeOnTickTwo
         TimeStart = True
@@ -90,7 +92,7 @@ Partial Public Class sybevel
     End Property
 
     Private Sub TimeOnTick(ByVal sender As Object, ByVal e As System.EventArgs)
-        AniControl(True)
+        Tmr.Start()
         pn = New System.Drawing.Pen(System.Drawing.Color.LightGreen, 1)     ' Draw Circle
         ' Once a full turn is reached, the second timer re-rolls the target positions. The angle
         ' restarts at 10, not 0, matching its initial value.
@@ -107,6 +109,7 @@ Partial Public Class sybevel
         Call dspElp(xrnd_obj, yrnd_obj)
         Call dspCharacter(xrnd_char, yrnd_char)
         Call dspNumber(xrnd_num, yrnd_num)
+        pn.Dispose()
     End Sub
 
     Private Sub dspElp(ByVal xrnd As Integer, ByVal yrnd As Integer)
@@ -169,6 +172,8 @@ Partial Public Class sybevel
         Dim grad As Graphics = Me.CreateGraphics()
         grad.FillPie(pgb, Me.rect, fAngle, 50)
         grad.Dispose()
+        pgb.Dispose()
+        gp.Dispose()
         ' From 10, six degrees per tick reaches 360 after 59 ticks, about 5.3 s at a 90 ms
         ' interval.
         fAngle += 6

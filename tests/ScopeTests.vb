@@ -12,9 +12,7 @@ Public Class ScopeTests
         Return scope
     End Function
 
-    ' The control's timers outlive its form, so the sweep is stopped before the form goes.
     Private Shared Sub Close(ByVal scope As sybevel)
-        scope.AniControl(False)
         scope.FindForm().Dispose()
     End Sub
 
@@ -77,30 +75,38 @@ Public Class ScopeTests
         Close(scope)
     End Sub
 
+    ' The six positions the targets are drawn at.
+    Private Shared Function Targets(ByVal scope As sybevel) As String
+        Return String.Join(",", New String() {"xrnd_char", "yrnd_char", "xrnd_num", "yrnd_num", "xrnd_obj", "yrnd_obj"}.Select(Function(n) CStr(Field(scope, n))))
+    End Function
+
     <Fact>
-    Public Sub SweepsAndWrapsAndRerollsTargets()
+    Public Sub SweepsAndWrapsAndRerollsTargetsOncePerTurn()
         Dim scope = ShowScope()
-        Dim seen As New HashSet(Of Integer)
-        For i As Integer = 1 To 40
+        Dim seen As New HashSet(Of String)
+        For i As Integer = 1 To 20
             Pump(50)
             Dim x As Integer = Field(scope, "xrnd_char"), y As Integer = Field(scope, "yrnd_char")
             Assert.InRange(x, 30, 30 + scope.Width \ 2)
             Assert.InRange(y, 25, 25 + scope.Height \ 2)
             Assert.InRange(CInt(Field(scope, "xrnd_obj")), 20, 119)
             Assert.InRange(CInt(Field(scope, "yrnd_obj")), 20, 119)
-            seen.Add(x * 1000 + y)
+            seen.Add(Targets(scope))
         Next
-        Assert.True(seen.Count > 1)
+        ' Rolled once when the sweep starts, then kept for the rest of the turn.
+        Assert.Equal(1, seen.Count)
         scope.AniControl(False)
         Dim angle As FieldInfo = GetType(sybevel).GetField("fAngle", Hidden)
         angle.SetValue(scope, 352.0F)
         Tick(scope)
         Assert.Equal(358.0F, angle.GetValue(scope))
         Tick(scope)
+        Dim before As String = Targets(scope)
         Tick(scope)
-        scope.AniControl(False)
         ' 364 wraps to 10, which is drawn, then advances by six.
         Assert.Equal(16.0F, angle.GetValue(scope))
+        Pump(300)
+        Assert.NotEqual(before, Targets(scope))
         Close(scope)
     End Sub
 
@@ -114,7 +120,27 @@ Public Class ScopeTests
         scope.AniControl(True)
         Pump(300)
         Assert.NotEqual(stopped, Field(scope, "fAngle"))
+        ' Entered again after focus has left, the sweep still takes one step a tick.
+        Dim frm As Form = scope.FindForm(), other As New Button()
+        frm.Controls.Add(other)
+        frm.ActiveControl = other
+        Pump(100)
+        frm.ActiveControl = scope
+        Pump(100)
+        scope.AniControl(False)
+        Dim angle As FieldInfo = GetType(sybevel).GetField("fAngle", Hidden)
+        angle.SetValue(scope, 100.0F)
+        GetType(Timer).GetMethod("OnTick", Hidden).Invoke(Field(scope, "Tmr"), New Object() {EventArgs.Empty})
+        Assert.Equal(106.0F, angle.GetValue(scope))
         Close(scope)
+    End Sub
+
+    <Fact>
+    Public Sub DisposingFormWhileSweepingStopsTimers()
+        Dim scope = ShowScope()
+        scope.FindForm().Dispose()
+        Pump(300)
+        Assert.True(scope.IsDisposed)
     End Sub
 
     <Fact>
@@ -129,9 +155,8 @@ Public Class ScopeTests
     Public Sub DrawsBlipAndLabels()
         Dim scope = ShowScope()
         scope.AniControl(False)
-        ' One more frame at the current positions, then stop before any timer can re-roll them.
+        ' One more frame at the current positions.
         Tick(scope)
-        scope.AniControl(False)
         Dim blip As Rectangle = Field(scope, "rectobj")
         Dim label As New Rectangle(Field(scope, "xrnd_char"), Field(scope, "yrnd_char"), 40, 16)
         Dim number As New Rectangle(Field(scope, "xrnd_num"), Field(scope, "yrnd_num"), 40, 16)
