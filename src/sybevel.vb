@@ -6,8 +6,8 @@ Imports System.Drawing.Imaging
 Imports System.Windows.Forms
 Partial Public Class sybevel
 
-    Private Tmr As New System.Windows.Forms.Timer()
-    Private TmrTwo As New System.Windows.Forms.Timer()
+    Private SweepTimer As New System.Windows.Forms.Timer()
+    Private TargetTimer As New System.Windows.Forms.Timer()
     Private rect As Rectangle
     Private rectobj As Rectangle
     Private fAngle As Single = 10.0F
@@ -43,17 +43,17 @@ Partial Public Class sybevel
     End Sub
 
     Private Sub TestAnimation_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
-        Tmr.Interval = 90
-        TmrTwo.Interval = 200
-        RemoveHandler Tmr.Tick, AddressOf TimeOnTick
-        RemoveHandler TmrTwo.Tick, AddressOf TimeOnTickTwo
-        AddHandler Tmr.Tick, AddressOf TimeOnTick
-        AddHandler TmrTwo.Tick, AddressOf TimeOnTickTwo
+        SweepTimer.Interval = 90
+        TargetTimer.Interval = 200
+        RemoveHandler SweepTimer.Tick, AddressOf SweepTimer_Tick
+        RemoveHandler TargetTimer.Tick, AddressOf TargetTimer_Tick
+        AddHandler SweepTimer.Tick, AddressOf SweepTimer_Tick
+        AddHandler TargetTimer.Tick, AddressOf TargetTimer_Tick
         TimeStart = True
         AniControl(True)
     End Sub
 
-    Private Sub TimeOnTickTwo(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TargetTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         Randomize()
         ' Int floors the value; a rect from 0 to 100 gives x from 30 to 79.
         xrnd_char = CInt(Int((((rect.Left + rect.Right) / 2) * Rnd()) + 30))
@@ -66,19 +66,19 @@ Partial Public Class sybevel
         xrnd_obj = CInt(Int((100 * Rnd()) + 20))
         yrnd_obj = CInt(Int((100 * Rnd()) + 20))
         ' Stopping here makes each re-roll happen once, 200 ms after it is started.
-        TmrTwo.Stop()
-        TmrTwo.Dispose()
+        TargetTimer.Stop()
+        TargetTimer.Dispose()
     End Sub
 
     Public Sub AniControl(ByVal TimeStart)
         If TimeStart = True Then
-            Tmr.Start()
-            TmrTwo.Start()
+            SweepTimer.Start()
+            TargetTimer.Start()
         Else
-            Tmr.Stop()
-            Tmr.Dispose()
-            TmrTwo.Stop()
-            TmrTwo.Dispose()
+            SweepTimer.Stop()
+            SweepTimer.Dispose()
+            TargetTimer.Stop()
+            TargetTimer.Dispose()
         End If
     End Sub
 
@@ -91,13 +91,13 @@ Partial Public Class sybevel
         End Set
     End Property
 
-    Private Sub TimeOnTick(ByVal sender As Object, ByVal e As System.EventArgs)
-        Tmr.Start()
+    Private Sub SweepTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+        SweepTimer.Start()
         pn = New System.Drawing.Pen(System.Drawing.Color.LightGreen, 1)     ' Draw Circle
-        ' Once a full turn is reached, the second timer re-rolls the target positions. The angle
+        ' Once a full turn is reached, the target timer re-rolls the target positions. The angle
         ' restarts at 10, not 0, matching its initial value.
         If fAngle >= 360.0F Then
-            Call TmrTwo.Start()
+            Call TargetTimer.Start()
             fAngle = 10.0F
         End If
         ' Order matters: the background disc overwrites the previous frame, then the spokes and

@@ -29,7 +29,7 @@ Public Class ScopeTests
     End Function
 
     Private Shared Sub Tick(ByVal scope As sybevel)
-        GetType(sybevel).GetMethod("TimeOnTick", Hidden).Invoke(scope, New Object() {scope, EventArgs.Empty})
+        GetType(sybevel).GetMethod("SweepTimer_Tick", Hidden).Invoke(scope, New Object() {scope, EventArgs.Empty})
     End Sub
 
     Private Shared Function Shot(ByVal scope As sybevel) As Bitmap
@@ -130,7 +130,7 @@ Public Class ScopeTests
         scope.AniControl(False)
         Dim angle As FieldInfo = GetType(sybevel).GetField("fAngle", Hidden)
         angle.SetValue(scope, 100.0F)
-        GetType(Timer).GetMethod("OnTick", Hidden).Invoke(Field(scope, "Tmr"), New Object() {EventArgs.Empty})
+        GetType(Timer).GetMethod("OnTick", Hidden).Invoke(Field(scope, "SweepTimer"), New Object() {EventArgs.Empty})
         Assert.Equal(106.0F, angle.GetValue(scope))
         Close(scope)
     End Sub
