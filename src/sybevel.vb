@@ -18,7 +18,7 @@ Partial Public Class sybevel
     Private yrnd_num As Integer = 50
     Private xrnd_obj As Integer = 30
     Private yrnd_obj As Integer = 30
-    Private TrueFalse As Boolean = False
+    Private bTimeStart As Boolean = False
     Private Ratio As Integer
     Private fnt As Font
     Private Char_Ary As String() = {"ABCD", "1010", "EFGH", "0011", "IJKL", "1100", _
@@ -84,10 +84,10 @@ Partial Public Class sybevel
 
     Private Property TimeStart() As Boolean
         Get
-            Return TrueFalse
+            Return bTimeStart
         End Get
         Set(ByVal value As Boolean)
-            TrueFalse = value
+            bTimeStart = value
         End Set
     End Property
 
