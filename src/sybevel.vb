@@ -19,7 +19,7 @@ Partial Public Class sybevel
     Private xrnd_obj As Integer = 30
     Private yrnd_obj As Integer = 30
     Private bTimeStart As Boolean = False
-    Private Ratio As Integer
+    Private RingGap As Integer
     Private fnt As Font
     Private Char_Ary As String() = {"ABCD", "1010", "EFGH", "0011", "IJKL", "1100", _
     "MNOP", "0101", "QRST", "1111", "UVWX", "1F0A", _
@@ -37,8 +37,8 @@ Partial Public Class sybevel
 
     Private Sub TestAnimation_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         rect = New Rectangle(0, 0, Me.Width, Me.Height)
-        ' Ring spacing: three inner rings and the rim split the radius into four.
-        Ratio = rect.Width \ 8
+        ' Three inner rings and the rim split the radius into four.
+        RingGap = rect.Width \ 8
         fnt = New Font(Me.Font, FontStyle.Bold)
     End Sub
 
@@ -155,7 +155,7 @@ Partial Public Class sybevel
     Private Sub InsideCircle()
         Dim gc As Graphics = Me.CreateGraphics()
         For i As Integer = 1 To 3
-            gc.DrawEllipse(pn, rect.Left + i * Ratio, rect.Top + i * Ratio, rect.Width - 2 * i * Ratio, rect.Height - 2 * i * Ratio)
+            gc.DrawEllipse(pn, rect.Left + i * RingGap, rect.Top + i * RingGap, rect.Width - 2 * i * RingGap, rect.Height - 2 * i * RingGap)
         Next
         gc.Dispose()
     End Sub
